@@ -339,7 +339,7 @@ Partial Public Class UCActPayeeDtlEdit
 
         objGridDT.Rows.Add(dr)
 
-        SetDataToCtrl(Me, objGridDT.Rows(0))
+        BindGridData()
     End Sub
 
     ''' <summary>
@@ -709,7 +709,7 @@ Partial Public Class UCActPayeeDtlEdit
                 objGridDT.Rows(0).Item("acvPlanName") = ctl_AcvPlanCode.SelectedItem.Text.Split(" ")(1)
             End If
             If ctl_AcvOutlayCode.SelectedValue <> "" Then
-                objGridDT.Rows(0).Item("acvOutlayName") = ctl_AcvOutlayCode.SelectedItem.Text.Split(" ")(1)
+                objGridDT.Rows(0).Item("acvOutlayName") = ctl_AcvOutlayCode.SelectedItem.Text.Split(New Char() {" "c}, StringSplitOptions.RemoveEmptyEntries)(1)
             End If
         End If
 
@@ -747,20 +747,20 @@ Partial Public Class UCActPayeeDtlEdit
             ' Only the first matching row is used. No match leaves the fields unchanged and shows
             ' a message.
             If dt.Rows.Count > 0 Then
-                SetCtrlVal(Me, "ctl_AcnEmpName", dt(0).Item("受款人名"))
-                SetCtrlVal(Me, "ctl_AcnDepCode", dt(0).Item("部門代碼"))
-                SetCtrlVal(Me, "ctl_AcnPayKind", dt(0).Item("受款人種類"))
+                SetCtrlVal(Me, "ctl_AcnEmpName", dt.Rows(0).Item("受款人名"))
+                SetCtrlVal(Me, "ctl_AcnDepCode", dt.Rows(0).Item("部門代碼"))
+                SetCtrlVal(Me, "ctl_AcnPayKind", dt.Rows(0).Item("受款人種類"))
 
-                SetCtrlVal(Me, "ctl_AcnPayCode", dt(0).Item("受款人代碼"))
-                SetCtrlVal(Me, "ctl_AcnBankCode", dt(0).Item("總行代碼"))
-                SetCtrlVal(Me, "ctl_AcnBranchCode", dt(0).Item("分行代碼"))
-                SetCtrlVal(Me, "ctl_AcnBankName", dt(0).Item("銀行名稱"))
-                SetCtrlVal(Me, "ctl_AcnDepositorNo", dt(0).Item("銀行帳號"))
-                SetCtrlVal(Me, "ctl_AcnDepositor", dt(0).Item("帳戶名稱"))
-                SetCtrlVal(Me, "ctl_AcnPayID", dt(0).Item("身分證號"))
-                SetCtrlVal(Me, "ctl_acnEMail", dt(0).Item("電子信箱"))
+                SetCtrlVal(Me, "ctl_AcnPayCode", dt.Rows(0).Item("受款人代碼"))
+                SetCtrlVal(Me, "ctl_AcnBankCode", dt.Rows(0).Item("總行代碼"))
+                SetCtrlVal(Me, "ctl_AcnBranchCode", dt.Rows(0).Item("分行代碼"))
+                SetCtrlVal(Me, "ctl_AcnBankName", dt.Rows(0).Item("銀行名稱"))
+                SetCtrlVal(Me, "ctl_AcnDepositorNo", dt.Rows(0).Item("銀行帳號"))
+                SetCtrlVal(Me, "ctl_AcnDepositor", dt.Rows(0).Item("帳戶名稱"))
+                SetCtrlVal(Me, "ctl_AcnPayID", dt.Rows(0).Item("身分證號"))
+                SetCtrlVal(Me, "ctl_acnEMail", dt.Rows(0).Item("電子信箱"))
 
-                SetCtrlVal(Me, "ctl_AcnDepCode", dt(0).Item("部門代碼"))
+                SetCtrlVal(Me, "ctl_AcnDepCode", dt.Rows(0).Item("部門代碼"))
             Else
                 WebMsgBox.Show("找不指定員工代碼的相關銀行資訊。")
             End If
