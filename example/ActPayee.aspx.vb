@@ -87,9 +87,9 @@ Public Class ActPayeePage
     Private Sub Page_PreRender(ByVal sender As Object, ByVal e As EventArgs) Handles Me.PreRender
         Dim isView As Boolean = Action = PageAction.View
         btnAdd.Enabled = isView
-        btnEdit.Enabled = isView
-        btnReject.Enabled = isView
-        btnDelete.Enabled = isView
+        btnEdit.Enabled = isView AndAlso AceNo <> 0
+        btnReject.Enabled = isView AndAlso AceNo <> 0
+        btnDelete.Enabled = isView AndAlso AceNo <> 0
         btnSave.Enabled = Not isView
         btnCancel.Enabled = Not isView
         btnNewLine.Disabled = isView OrElse DtlPass
