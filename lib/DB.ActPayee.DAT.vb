@@ -4,22 +4,13 @@ Imports MyDBTools
 Namespace DB.ActPayee.DAT.DAL
 
     ''' <summary>
-    ''' Batch headers (actPayeeMain). A number of 0 means any.
+    ''' Batch headers (actPayeeMain). A year or number of 0 means any.
     ''' </summary>
     Public Class ActPayeeMain
         Inherits MyAutoUpdateDBData.AutoUpdateDB
 
         Public Shared Function GetSelectDT(ByVal parAceYear As Integer, ByVal parAceNo As Integer) As DataTable
-            Dim vPara As New DBBaseTool.ParameterCollection
-            Dim strSql As String = "SELECT * FROM actPayeeMain WHERE aceYear=@aceYear"
-            vPara.Add(DBSQLTool.GetSqlParameter("@aceYear", parAceYear, SqlDbType.Int))
-            If parAceNo <> 0 Then
-                strSql &= " AND aceNo=@aceNo"
-                vPara.Add(DBSQLTool.GetSqlParameter("@aceNo", parAceNo, SqlDbType.Int))
-            End If
-            Dim dt As DataTable = DBSQLTool.GetDBTable(strSql & " ORDER BY aceYear, aceNo", vPara)
-            dt.TableName = "actPayeeMain"
-            Return dt
+            Return ActPayeeDtl.SelectRows("actPayeeMain", parAceYear, parAceNo, 0, Nothing, "aceYear, aceNo")
         End Function
 
         Public Shared Function GetEmptyDT() As DataTable

@@ -27,7 +27,7 @@ Namespace MyAutoDataCollection.CollectByAttributes
                     If Not parSkipMissing Then parRow(col) = DBNull.Value
                     Continue For
                 End If
-                Dim objValue As Object = ObjCtrlTool.GetCtrlVal(parParent, ctl.ID)
+                Dim objValue As Object = ObjCtrlTool.CtrlValue(ctl)
                 If col.DataType IsNot GetType(String) AndAlso TypeOf objValue Is String AndAlso CStr(objValue).Trim = "" Then
                     objValue = DBNull.Value
                 End If

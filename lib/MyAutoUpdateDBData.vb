@@ -23,29 +23,25 @@ Namespace MyAutoUpdateDBData
         ''' </summary>
         Public Shared Sub AutoUpdateDataToDBSrv(ByVal parDT As DataTable, ByVal parType As EnumClass.SqlDMLType,
                                                 ByVal parCmd As SqlCommand, ByVal parCn As SqlConnection, ByVal parTrans As SqlTransaction)
+            Dim names As New List(Of String), sets As New List(Of String), keys As New List(Of String)
+            For Each col As DataColumn In parDT.Columns
+                Dim strPar As String = col.ColumnName & "=@p" & col.Ordinal
+                names.Add(col.ColumnName)
+                If Array.IndexOf({"aceyear", "aceno", "acdno"}, col.ColumnName.ToLower) >= 0 Then keys.Add(strPar) Else sets.Add(strPar)
+            Next
+            Dim strSql As String = If(parType = EnumClass.SqlDMLType.Insert,
+                                      "INSERT INTO " & parDT.TableName & " (" & String.Join(", ", names) & ") VALUES (@p" &
+                                      String.Join(", @p", Enumerable.Range(0, names.Count)) & ")",
+                                      "UPDATE " & parDT.TableName & " SET " & String.Join(", ", sets) & " WHERE " & String.Join(" AND ", keys))
             Dim isNew As Boolean = DBSQLTool.CheckConnection(parCmd, parTrans, parCn)
             Try
+                parCmd.CommandText = strSql
                 For Each dr As DataRow In parDT.Rows
                     If dr.RowState = DataRowState.Deleted Then Continue For
-                    Dim names As New List(Of String), sets As New List(Of String), keys As New List(Of String)
                     parCmd.Parameters.Clear()
                     For Each col As DataColumn In parDT.Columns
-                        Dim strPar As String = "@p" & col.Ordinal
-                        parCmd.Parameters.AddWithValue(strPar, dr(col))
-                        names.Add(col.ColumnName)
-                        If Array.IndexOf({"aceyear", "aceno", "acdno"}, col.ColumnName.ToLower) >= 0 Then
-                            keys.Add(col.ColumnName & "=" & strPar)
-                        Else
-                            sets.Add(col.ColumnName & "=" & strPar)
-                        End If
+                        parCmd.Parameters.AddWithValue("@p" & col.Ordinal, dr(col))
                     Next
-                    If parType = EnumClass.SqlDMLType.Insert Then
-                        parCmd.CommandText = "INSERT INTO " & parDT.TableName & " (" & String.Join(", ", names) & ") VALUES (@p" &
-                                             String.Join(", @p", Enumerable.Range(0, names.Count)) & ")"
-                    Else
-                        parCmd.CommandText = "UPDATE " & parDT.TableName & " SET " & String.Join(", ", sets) &
-                                             " WHERE " & String.Join(" AND ", keys)
-                    End If
                     parCmd.ExecuteNonQuery()
                 Next
                 If isNew Then parTrans.Commit()

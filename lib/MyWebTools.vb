@@ -25,12 +25,15 @@ Namespace MyWebTools
         ''' inputs; Nothing when the control is not there.
         ''' </summary>
         Public Shared Function GetCtrlVal(ByVal parParent As Control, ByVal parID As String) As Object
-            Dim ctl As Control = FindCtrl(parParent, parID)
-            If TypeOf ctl Is CheckBox Then Return CType(ctl, CheckBox).Checked
-            If TypeOf ctl Is ListControl Then Return CType(ctl, ListControl).SelectedValue
-            If TypeOf ctl Is ITextControl Then Return CType(ctl, ITextControl).Text
-            If TypeOf ctl Is HtmlInputControl Then Return CType(ctl, HtmlInputControl).Value
-            If TypeOf ctl Is HiddenField Then Return CType(ctl, HiddenField).Value
+            Return CtrlValue(FindCtrl(parParent, parID))
+        End Function
+
+        Friend Shared Function CtrlValue(ByVal parCtl As Control) As Object
+            If TypeOf parCtl Is CheckBox Then Return CType(parCtl, CheckBox).Checked
+            If TypeOf parCtl Is ListControl Then Return CType(parCtl, ListControl).SelectedValue
+            If TypeOf parCtl Is ITextControl Then Return CType(parCtl, ITextControl).Text
+            If TypeOf parCtl Is HtmlInputControl Then Return CType(parCtl, HtmlInputControl).Value
+            If TypeOf parCtl Is HiddenField Then Return CType(parCtl, HiddenField).Value
             Return Nothing
         End Function
 
