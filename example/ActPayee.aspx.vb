@@ -15,6 +15,7 @@ Public Class ActPayeePage
     Inherits System.Web.UI.Page
 
     Private Const DtlSessionID As String = "ActPayeeDtlList"
+    ' The controls' default temp table: their TableName is left unset, so they fall back to it.
     Private Const DtlTableName As String = "ZTempActPayeeDtl"
 
     Protected WithEvents ucMain As UI.ActPayee.UC.UCActPayeeMain
@@ -70,7 +71,6 @@ Public Class ActPayeePage
         ucMain.AceKind = box("aceKind")
         ucDtl.AceKind = box("aceKind")
         ucDtl.SessionID = DtlSessionID
-        ucDtl.TableName = DtlTableName
         HandOn()
     End Sub
 
@@ -94,7 +94,7 @@ Public Class ActPayeePage
         btnCancel.Enabled = Not isView
         btnNewLine.Disabled = isView OrElse DtlPass
         ClientScript.RegisterClientScriptBlock(Me.GetType, "dtlEditUrl", "var dtlEditUrl = 'DtlEdit.aspx?aceYear=" & AceYear &
-                                               "&aceNo=" & AceNo & "&SessionID=" & DtlSessionID & "&TableName=" & DtlTableName & "';", True)
+                                               "&aceNo=" & AceNo & "&SessionID=" & DtlSessionID & "';", True)
     End Sub
 
     Private Sub btnAdd_Click(ByVal sender As Object, ByVal e As EventArgs) Handles btnAdd.Click

@@ -319,8 +319,8 @@ Public Class UCActPayeeDtl
 
                     ' Both temp-table calls use the same key and the same transaction, so the
                     ' rollback in the catch undoes them together.
-                    DB.ActPayee.DAT.actPayeeDtlTemp.RemoveData(strCtrlTableName, intCtrlAceYear, intCtrlAceNo, intCtrlAcdNo, cn, sTrans)
-                    DB.ActPayee.DAT.actPayeeDtlTemp.DeleteSelectData(strCtrlTableName, intCtrlAceYear, intCtrlAceNo, intCtrlAcdNo, cn, sTrans)
+                    DB.ActPayee.DAT.actPayeeDtlTemp.RemoveData(TableName, intCtrlAceYear, intCtrlAceNo, intCtrlAcdNo, cn, sTrans)
+                    DB.ActPayee.DAT.actPayeeDtlTemp.DeleteSelectData(TableName, intCtrlAceYear, intCtrlAceNo, intCtrlAcdNo, cn, sTrans)
 
                 Else
                     Dim ctlRejectFlag As CheckBox = CType(ObjCtrlTool.FindCtrl(rowData, "ctl_AcnRejectFlag"), CheckBox)
@@ -344,8 +344,8 @@ Public Class UCActPayeeDtl
             Session(strCtrlSessionID) = objGrid2DT
 
             ' Commit comes before AcceptChanges, so row states only become final once the database
-            ' work has succeeded. On failure the catch rolls back, undoes the row edits and does
-            ' not rethrow, so callers get the pre-edit table and no error.
+            ' work has succeeded. On failure the catch rolls back, undoes the row edits and
+            ' rethrows, so callers get the pre-edit table and the error.
             sTrans.Commit()
 
             objGrid2DT.AcceptChanges()
@@ -353,6 +353,9 @@ Public Class UCActPayeeDtl
         Catch ex As Exception
             objGrid2DT.RejectChanges()
             sTrans.Rollback()
+            Throw ex
+        Finally
+            If cnFlag = True Then CloseCn(cn, cmd, sTrans)
         End Try
 
     End Sub

@@ -671,10 +671,9 @@ Partial Public Class UCActPayeeDtlEdit
         Dim lsql As String
 
         dt = Session(strCtrlSessionID)
-        ' This uses the field directly, so the "ZTempActPayeeDtl" default from TableName does not
-        ' apply. For example, "ZTempActPayeeDtl" becomes "ZTempActPayeeDtlSelect", which is then
-        ' assigned as the grid table's name.
-        lsql = strCtrlTableName & "Select"
+        ' An unset TableName falls back to "ZTempActPayeeDtl", which becomes "ZTempActPayeeDtlSelect",
+        ' then assigned as the grid table's name.
+        lsql = TableName & "Select"
 
         ''----------------------------------------------------
         '' ----控制資料項次不錯
@@ -690,7 +689,7 @@ Partial Public Class UCActPayeeDtlEdit
             ' The new line number is written into the control before SaveGridData runs, so the
             ' collected row carries it. Lines added here are also flagged "1" in the input-source
             ' field.
-            newAcdNo = DB.ActPayee.DAT.actPayeeFun.GetNewMaxAcdNoInEditStatus(dt, strCtrlTableName)
+            newAcdNo = DB.ActPayee.DAT.actPayeeFun.GetNewMaxAcdNoInEditStatus(dt, TableName)
             ctl_AcdNo.Text = newAcdNo
             ctl_acnInputSourFlag.Value = "1"
         End If
