@@ -40,7 +40,7 @@ Partial Public Class UCActPayeeMain
             Return Me.objCtrlParamsBox
         End Get
         Set(value As MyCoreTools.ParamsBox)
-            Me.objCtrlParamsBox = CType(value, MyCoreTools.ParamsBox)
+            Me.objCtrlParamsBox = value
         End Set
     End Property
 
@@ -49,7 +49,7 @@ Partial Public Class UCActPayeeMain
             Return Me.enuCtrPageAction
         End Get
         Set(value As MyCoreTools.EnumFun.PageAction)
-            Me.enuCtrPageAction = CType(value, MyCoreTools.EnumFun.PageAction)
+            Me.enuCtrPageAction = value
         End Set
     End Property
     Public Property AceYear() As Integer
@@ -57,7 +57,7 @@ Partial Public Class UCActPayeeMain
             Return Me.intCtrlAceYear
         End Get
         Set(ByVal value As Integer)
-            Me.intCtrlAceYear = CType(value, Integer)
+            Me.intCtrlAceYear = value
         End Set
     End Property
     ''' <summary>
@@ -72,7 +72,7 @@ Partial Public Class UCActPayeeMain
             Return Me.intCtrlAceNo
         End Get
         Set(ByVal value As Integer)
-            Me.intCtrlAceNo = CType(value, Integer)
+            Me.intCtrlAceNo = value
             ObjCtrlTool.SetCtrlVal(Me, "ctl_AceNo", Me.intCtrlAceNo)
         End Set
     End Property
@@ -87,7 +87,7 @@ Partial Public Class UCActPayeeMain
             Return Me.strCtrlAceWordNum
         End Get
         Set(ByVal value As String)
-            Me.strCtrlAceWordNum = CType(value, String)
+            Me.strCtrlAceWordNum = value
             ObjCtrlTool.SetCtrlVal(Me, "ctl_AceWordNum", Me.strCtrlAceWordNum)
         End Set
     End Property
@@ -102,7 +102,7 @@ Partial Public Class UCActPayeeMain
             Return objGridDT
         End Get
         Set(ByVal value As DataTable)
-            objGridDT = CType(value, DataTable)
+            objGridDT = value
         End Set
     End Property
 
@@ -112,7 +112,7 @@ Partial Public Class UCActPayeeMain
             Return Me.strCtrlAceKind
         End Get
         Set(ByVal value As String)
-            Me.strCtrlAceKind = CType(value, String)
+            Me.strCtrlAceKind = value
         End Set
     End Property
 
