@@ -542,7 +542,6 @@ Public Class UCActPayeeDtl
     ''' <remarks></remarks>
     Private Function CheckAllInputData() As String
         Dim strMsg As String = ""
-        Dim blnReSetFlag As Boolean = False
 
         If strMsg = "" Then strMsg = "OK"
 

@@ -318,7 +318,6 @@ Partial Public Class UCActPayeeMain
     Private Function CheckAllInputData() As String
 
         Dim strChkMsg As String = ""
-        Dim IsAceWordNumNeedChk As Boolean = False
 
         If strChkMsg = "" Then
             strChkMsg = "OK"

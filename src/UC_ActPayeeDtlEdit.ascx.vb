@@ -485,7 +485,6 @@ Partial Public Class UCActPayeeDtlEdit
 
     Private Function CheckAllInputData() As String
         Dim msgError As String = ""
-        Dim blnOK As Boolean = False
 
         If msgError = "" Then
             msgError = "OK"
