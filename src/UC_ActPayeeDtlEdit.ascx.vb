@@ -285,7 +285,7 @@ Partial Public Class UCActPayeeDtlEdit
         dr("aceNo") = intCtrlAceNo
         dr("acnDepCode") = GetCtrlVal(Me, "ctl_AcnDepCode")
 
-        Dim ltxt As String = ""
+        Dim lacvOutlayYear As String = ""
         Dim lacvPlanCode As String = ""
         Dim lacvOutlayCode As String = ""
         Dim lacvPlanName As String = ""
@@ -296,7 +296,7 @@ Partial Public Class UCActPayeeDtlEdit
             lacvPlanCode = Ddl.SelectedValue
             ' A value without ":" is used whole as the code and leaves the year text unchanged.
             If lacvPlanCode.IndexOf(":") >= 0 Then
-                ltxt = lacvPlanCode.Split(":")(0)
+                lacvOutlayYear = lacvPlanCode.Split(":")(0)
                 lacvPlanCode = lacvPlanCode.Split(":")(1)
             End If
             lacvPlanName = Ddl.SelectedItem.Text
@@ -307,7 +307,7 @@ Partial Public Class UCActPayeeDtlEdit
             lacvOutlayCode = Ddl.SelectedValue
             If lacvOutlayCode.IndexOf(":") >= 0 Then
                 ' When both dropdowns carry a year, the outlay's year replaces the plan's year.
-                ltxt = lacvOutlayCode.Split(":")(0)
+                lacvOutlayYear = lacvOutlayCode.Split(":")(0)
                 lacvOutlayCode = lacvOutlayCode.Split(":")(1)
             End If
 
@@ -326,9 +326,9 @@ Partial Public Class UCActPayeeDtlEdit
 
         ' Val of an empty or non-numeric year gives 0, which equals Nothing for a number. The
         ' session's default year is then used. "7:A01" gives 7.
-        dr("acvOutlayYear") = IIf(Val(ltxt & "") = Nothing, _
+        dr("acvOutlayYear") = IIf(Val(lacvOutlayYear & "") = Nothing, _
                                   SessionManager.Default_Year, _
-                                  ltxt)
+                                  lacvOutlayYear)
         dr("acvPlanCode") = lacvPlanCode
         dr("acvOutlayCode") = lacvOutlayCode
         dr("acvPlanName") = IIf((lacvPlanCode & "") <> "", _
@@ -400,7 +400,7 @@ Partial Public Class UCActPayeeDtlEdit
         CollectData(Me, objGridDT)
 
 
-        Dim ltxt As String = ""
+        Dim lacvOutlayYear As String = ""
         Dim lacvPlanCode As String = ""
         Dim lacvOutlayCode As String = ""
         Dim lacvPlanName As String = ""
@@ -412,7 +412,7 @@ Partial Public Class UCActPayeeDtlEdit
             If Ddl Is Nothing = False Then
                 lacvPlanCode = Ddl.SelectedValue
                 If lacvPlanCode.IndexOf(":") >= 0 Then
-                    ltxt = lacvPlanCode.Split(":")(0)
+                    lacvOutlayYear = lacvPlanCode.Split(":")(0)
                     lacvPlanCode = lacvPlanCode.Split(":")(1)
                 End If
                 lacvPlanName = Ddl.SelectedItem.Text
@@ -422,7 +422,7 @@ Partial Public Class UCActPayeeDtlEdit
             If Ddl Is Nothing = False Then
                 lacvOutlayCode = Ddl.SelectedValue
                 If lacvOutlayCode.IndexOf(":") >= 0 Then
-                    ltxt = lacvOutlayCode.Split(":")(0)
+                    lacvOutlayYear = lacvOutlayCode.Split(":")(0)
                     lacvOutlayCode = lacvOutlayCode.Split(":")(1)
                 End If
 
@@ -437,9 +437,9 @@ Partial Public Class UCActPayeeDtlEdit
                 objGridDT.Rows(0).Item("acnSubKindName") = Ddl.SelectedItem.Text
             End If
 
-            objGridDT.Rows(0).Item("acvOutlayYear") = IIf(Val(ltxt & "") = Nothing, _
+            objGridDT.Rows(0).Item("acvOutlayYear") = IIf(Val(lacvOutlayYear & "") = Nothing, _
                                                       SessionManager.Default_Year, _
-                                                      ltxt)
+                                                      lacvOutlayYear)
             objGridDT.Rows(0).Item("acvPlanCode") = lacvPlanCode
             objGridDT.Rows(0).Item("acvOutlayCode") = lacvOutlayCode
             objGridDT.Rows(0).Item("acvPlanName") = IIf((lacvPlanCode & "") <> "", _
@@ -609,7 +609,7 @@ Partial Public Class UCActPayeeDtlEdit
             dr = dt.DefaultView.Item(idx).Row
             CollectData(Me, dr, True)
 
-            Dim ltxt As String
+            Dim lacvOutlayYear As String
 
             Dim lacvPlanCode As String
             Dim lacvOutlayCode As String
@@ -621,7 +621,7 @@ Partial Public Class UCActPayeeDtlEdit
             If Ddl Is Nothing = False Then
                 lacvPlanCode = Ddl.SelectedValue
                 If lacvPlanCode.IndexOf(":") >= 0 Then
-                    ltxt = lacvPlanCode.Split(":")(0)
+                    lacvOutlayYear = lacvPlanCode.Split(":")(0)
                     lacvPlanCode = lacvPlanCode.Split(":")(1)
                 End If
                 lacvPlanName = Ddl.SelectedItem.Text
@@ -631,15 +631,15 @@ Partial Public Class UCActPayeeDtlEdit
             If Ddl Is Nothing = False Then
                 lacvOutlayCode = Ddl.SelectedValue
                 If lacvOutlayCode.IndexOf(":") >= 0 Then
-                    ltxt = lacvOutlayCode.Split(":")(0)
+                    lacvOutlayYear = lacvOutlayCode.Split(":")(0)
                     lacvOutlayCode = lacvOutlayCode.Split(":")(1)
                 End If
                 lacvOutlayName = Ddl.SelectedItem.Text
             End If
 
-            dr("acvOutlayYear") = IIf(Val(ltxt & "") = Nothing, _
+            dr("acvOutlayYear") = IIf(Val(lacvOutlayYear & "") = Nothing, _
                           SessionManager.Default_Year, _
-                          ltxt)
+                          lacvOutlayYear)
             dr("acvPlanCode") = lacvPlanCode
             dr("acvOutlayCode") = lacvOutlayCode
 
@@ -667,12 +667,12 @@ Partial Public Class UCActPayeeDtlEdit
 
     Public Sub SaveActPayeeDtlData()
         Dim dt As Data.DataTable
-        Dim lsql As String
+        Dim lSelectTableName As String
 
         dt = Session(strCtrlSessionID)
         ' An unset TableName falls back to "ZTempActPayeeDtl", which becomes "ZTempActPayeeDtlSelect",
         ' then assigned as the grid table's name.
-        lsql = TableName & "Select"
+        lSelectTableName = TableName & "Select"
 
         ''----------------------------------------------------
         '' ----控制資料項次不錯
@@ -695,7 +695,7 @@ Partial Public Class UCActPayeeDtlEdit
         ''----------------------------------------------------
 
         SaveGridData()
-        objGridDT.TableName = lsql
+        objGridDT.TableName = lSelectTableName
 
         If objGridDT.Rows.Count > 0 Then
             ' The department name is copied only when a department is selected. An empty choice
