@@ -233,10 +233,10 @@ Partial Public Class UCActPayeeMain
 
         ' AceYear returns the stored field, not ctl_AceYear. AceNo returns its cached value if one
         ' is set, else the number just placed in the box.
-        Dim selLSBAct As DataTable = ActPayeeMain.GetSelectDT(AceYear, AceNo)
-        If selLSBAct.Rows.Count > 0 Then
-            ObjCtrlTool.SetCtrlVal(Me, "ctl_AcpMemo", selLSBAct.Rows(0)("acmMemo"))
-            ObjCtrlTool.SetCtrlVal(Me, "ctl_AcpSubMemo", selLSBAct.Rows(0)("acmSubMemo"))
+        Dim selMain As DataTable = ActPayeeMain.GetSelectDT(AceYear, AceNo)
+        If selMain.Rows.Count > 0 Then
+            ObjCtrlTool.SetCtrlVal(Me, "ctl_AcpMemo", selMain.Rows(0)("acmMemo"))
+            ObjCtrlTool.SetCtrlVal(Me, "ctl_AcpSubMemo", selMain.Rows(0)("acmSubMemo"))
         End If
 
     End Sub
