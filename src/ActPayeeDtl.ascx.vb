@@ -88,16 +88,16 @@ Public Class UCActPayeeDtl
     ''' 要顯示的資料來源
     ''' </summary>
     ''' <remarks></remarks>
-    Private objGrid2DT As DataTable
+    Private objGridDT As DataTable
     Public Property DataSource As DataTable
         Get
             ' Reading DataSource first runs SaveGridData, so every read applies the grid's pending
             ' edits to the session table and the temp tables inside a transaction.
             SaveGridData()
-            Return objGrid2DT
+            Return objGridDT
         End Get
         Set(ByVal value As DataTable)
-            objGrid2DT = value
+            objGridDT = value
         End Set
     End Property
 
@@ -174,15 +174,15 @@ Public Class UCActPayeeDtl
             '依狀況，設定各按鈕狀態
             BtnSaveStatus()
         End If
-        ' Keeps objGrid2DT non-null on a first load before any data has been fetched.
-        If objGrid2DT Is Nothing Then
-            objGrid2DT = GetEmptyDT()
+        ' Keeps objGridDT non-null on a first load before any data has been fetched.
+        If objGridDT Is Nothing Then
+            objGridDT = GetEmptyDT()
         End If
         ' In Add and Edit, the rows posted back from the grid are pushed into the session table on
         ' Load, before any button handler reads it.
         If PageAction = PageAction.Add OrElse _
            PageAction = PageAction.Edit Then
-            'Save Grid 上的資料至 objGrid2DT
+            'Save Grid 上的資料至 objGridDT
             SaveGridData()
         End If
     End Sub
@@ -198,7 +198,7 @@ Public Class UCActPayeeDtl
                 AceYear = Default_Year
             End If
 
-            objGrid2DT = DB.ActPayee.DAT.DAL.ActPayeeDtl.GetSelectDT(AceYear, IIf(AceNo = 0, -1, AceNo), 0, , , " acdNo ")
+            objGridDT = DB.ActPayee.DAT.DAL.ActPayeeDtl.GetSelectDT(AceYear, IIf(AceNo = 0, -1, AceNo), 0, , , " acdNo ")
         End If
         BindGridData()
     End Sub
@@ -221,17 +221,17 @@ Public Class UCActPayeeDtl
     End Function
 
     ''' <summary>
-    ''' 儲存 Grid 資料至 objGrid2DT
+    ''' 儲存 Grid 資料至 objGridDT
     ''' </summary>
     ''' <remarks></remarks>
     Public Sub SaveGridDataV1()
-        If objGrid2DT Is Nothing Then
-            objGrid2DT = GetEmptyDT()
+        If objGridDT Is Nothing Then
+            objGridDT = GetEmptyDT()
         End If
 
-        objGrid2DT.Clear()
+        objGridDT.Clear()
 
-        objGrid2DT = CType(Session(strCtrlSessionID), DataTable)
+        objGridDT = CType(Session(strCtrlSessionID), DataTable)
 
         Dim intCtrlAceYear As Integer
         Dim intCtrlAceNo As Integer
@@ -247,11 +247,11 @@ Public Class UCActPayeeDtl
                 intCtrlAceNo = ToMyInteger(GetCtrlVal(rowData, "ctl_AceNo").ToString)
                 intCtrlAcdNo = ToMyInteger(GetCtrlVal(rowData, "ctl_AcdNo").ToString)
 
-                objGrid2DT.DefaultView.Sort = "aceYear, aceNo, acdNo"
-                intCtrlRow = objGrid2DT.DefaultView.Find(New Object() {intCtrlAceYear, intCtrlAceNo, intCtrlAcdNo})
+                objGridDT.DefaultView.Sort = "aceYear, aceNo, acdNo"
+                intCtrlRow = objGridDT.DefaultView.Find(New Object() {intCtrlAceYear, intCtrlAceNo, intCtrlAcdNo})
                 If intCtrlRow > -1 Then
-                    objGrid2DT.DefaultView.Item(intCtrlRow).Delete()
-                    objGrid2DT.AcceptChanges()
+                    objGridDT.DefaultView.Item(intCtrlRow).Delete()
+                    objGridDT.AcceptChanges()
                 End If
 
             ElseIf GetCtrlVal(rowData, "ctl_AcnRejectFlag") = True Then
@@ -262,27 +262,27 @@ Public Class UCActPayeeDtl
 
                 Dim strCtrlAcnRejectMemo As String = CType(GetCtrlVal(rowData, "ctl_AcnRejectMemo"), String)
 
-                objGrid2DT.DefaultView.Sort = "aceYear, aceNo, acdNo"
-                intCtrlRow = objGrid2DT.DefaultView.Find(New Object() {intCtrlAceYear, intCtrlAceNo, intCtrlAcdNo})
+                objGridDT.DefaultView.Sort = "aceYear, aceNo, acdNo"
+                intCtrlRow = objGridDT.DefaultView.Find(New Object() {intCtrlAceYear, intCtrlAceNo, intCtrlAcdNo})
                 If intCtrlRow > -1 Then
-                    objGrid2DT.DefaultView.Item(intCtrlRow).Item("acnRejectFlag") = "1"
-                    objGrid2DT.DefaultView.Item(intCtrlRow).Item("acnRejectMemo") = strCtrlAcnRejectMemo
-                    objGrid2DT.AcceptChanges()
+                    objGridDT.DefaultView.Item(intCtrlRow).Item("acnRejectFlag") = "1"
+                    objGridDT.DefaultView.Item(intCtrlRow).Item("acnRejectMemo") = strCtrlAcnRejectMemo
+                    objGridDT.AcceptChanges()
                 End If
             End If
         Next
 
-        Session(strCtrlSessionID) = objGrid2DT
+        Session(strCtrlSessionID) = objGridDT
 
     End Sub
 
     Public Sub SaveGridData()
         '將變更後的 DataSource 傳來
-        objGrid2DT = CType(Session(strCtrlSessionID), DataTable)
+        objGridDT = CType(Session(strCtrlSessionID), DataTable)
 
         '防止第一次載入時為空值
-        If objGrid2DT Is Nothing Then
-            objGrid2DT = GetEmptyDT()
+        If objGridDT Is Nothing Then
+            objGridDT = GetEmptyDT()
         End If
 
         Dim intCtrlAceYear As Integer
@@ -309,12 +309,12 @@ Public Class UCActPayeeDtl
                     ' DataView.Find matches on the Sort columns, so Sort must be set first and the
                     ' key array must follow the same order: year, number, detail number. Find
                     ' returns -1 when no row matches.
-                    objGrid2DT.DefaultView.Sort = "aceYear, aceNo, acdNo"
-                    intCtrlRow = objGrid2DT.DefaultView.Find(New Object() {intCtrlAceYear, intCtrlAceNo, intCtrlAcdNo})
+                    objGridDT.DefaultView.Sort = "aceYear, aceNo, acdNo"
+                    intCtrlRow = objGridDT.DefaultView.Find(New Object() {intCtrlAceYear, intCtrlAceNo, intCtrlAcdNo})
                     If intCtrlRow > -1 Then
                         ' The row is only marked deleted here; it stays in the table until
                         ' AcceptChanges after commit, and RejectChanges restores it on failure.
-                        objGrid2DT.DefaultView.Item(intCtrlRow).Delete()
+                        objGridDT.DefaultView.Item(intCtrlRow).Delete()
                     End If
 
                     ' Both temp-table calls use the same key and the same transaction, so the
@@ -330,28 +330,28 @@ Public Class UCActPayeeDtl
 
                     Dim strCtrlAcnRejectMemo As String = CType(GetCtrlVal(rowData, "ctl_AcnRejectMemo"), String)
 
-                    objGrid2DT.DefaultView.Sort = "aceYear, aceNo, acdNo"
-                    intCtrlRow = objGrid2DT.DefaultView.Find(New Object() {intCtrlAceYear, intCtrlAceNo, intCtrlAcdNo})
+                    objGridDT.DefaultView.Sort = "aceYear, aceNo, acdNo"
+                    intCtrlRow = objGridDT.DefaultView.Find(New Object() {intCtrlAceYear, intCtrlAceNo, intCtrlAcdNo})
                     If intCtrlRow > -1 Then
                         ' The flag is written for every row that is not deleted, checked or not,
                         ' so clearing the box also clears a reject that was saved earlier.
-                        objGrid2DT.DefaultView.Item(intCtrlRow).Item("acnRejectFlag") = MyExtensionsTools.ExtenBoolean.ToMyBooleanToString(ctlRejectFlag.Checked.ToString)
-                        objGrid2DT.DefaultView.Item(intCtrlRow).Item("acnRejectMemo") = strCtrlAcnRejectMemo
+                        objGridDT.DefaultView.Item(intCtrlRow).Item("acnRejectFlag") = MyExtensionsTools.ExtenBoolean.ToMyBooleanToString(ctlRejectFlag.Checked.ToString)
+                        objGridDT.DefaultView.Item(intCtrlRow).Item("acnRejectMemo") = strCtrlAcnRejectMemo
                     End If
                 End If
             Next
 
-            Session(strCtrlSessionID) = objGrid2DT
+            Session(strCtrlSessionID) = objGridDT
 
             ' Commit comes before AcceptChanges, so row states only become final once the database
             ' work has succeeded. On failure the catch rolls back, undoes the row edits and
             ' rethrows, so callers get the pre-edit table and the error.
             sTrans.Commit()
 
-            objGrid2DT.AcceptChanges()
+            objGridDT.AcceptChanges()
 
         Catch ex As Exception
-            objGrid2DT.RejectChanges()
+            objGridDT.RejectChanges()
             sTrans.Rollback()
             Throw ex
         Finally
@@ -365,12 +365,12 @@ Public Class UCActPayeeDtl
             If PageAction = PageAction.Add OrElse _
                PageAction = PageAction.Edit Then
 
-                ' In Add and Edit the grid binds the session table, not objGrid2DT. If the session
+                ' In Add and Edit the grid binds the session table, not objGridDT. If the session
                 ' entry is empty, EmptyGridShowHeader still keeps the header visible.
                 .DataSource = Session(strCtrlSessionID)
 
             Else
-                .DataSource = objGrid2DT
+                .DataSource = objGridDT
             End If
 
             .DataBind()
@@ -440,9 +440,9 @@ Public Class UCActPayeeDtl
     Public Sub AddData()
         TxtClear(True)
         '取得空資料表
-        objGrid2DT = DB.ActPayee.DAT.DAL.ActPayeeDtl.GetSelectDT(AceYear, IIf(AceNo = 0, -1, AceNo), 0, , " And 1=2")
+        objGridDT = DB.ActPayee.DAT.DAL.ActPayeeDtl.GetSelectDT(AceYear, IIf(AceNo = 0, -1, AceNo), 0, , " And 1=2")
 
-        Session(strCtrlSessionID) = objGrid2DT
+        Session(strCtrlSessionID) = objGridDT
 
         BtnAddStatus()
     End Sub
@@ -453,9 +453,9 @@ Public Class UCActPayeeDtl
     ''' <remarks></remarks>
     Public Sub EditData()
         '取得資料
-        objGrid2DT = DB.ActPayee.DAT.DAL.ActPayeeDtl.GetSelectDT(AceYear, IIf(AceNo = 0, -1, AceNo))
+        objGridDT = DB.ActPayee.DAT.DAL.ActPayeeDtl.GetSelectDT(AceYear, IIf(AceNo = 0, -1, AceNo))
 
-        Session(strCtrlSessionID) = objGrid2DT
+        Session(strCtrlSessionID) = objGridDT
 
         BtnAddStatus()
     End Sub
@@ -527,9 +527,9 @@ Public Class UCActPayeeDtl
     ''' <remarks></remarks>
     Public Sub EditDtlPassData()
         '取得資料
-        objGrid2DT = DB.ActPayee.DAT.DAL.ActPayeeDtl.GetSelectDT(AceYear, IIf(AceNo = 0, -1, AceNo))
+        objGridDT = DB.ActPayee.DAT.DAL.ActPayeeDtl.GetSelectDT(AceYear, IIf(AceNo = 0, -1, AceNo))
 
-        Session(strCtrlSessionID) = objGrid2DT
+        Session(strCtrlSessionID) = objGridDT
     End Sub
 
 #End Region
@@ -556,9 +556,9 @@ Public Class UCActPayeeDtl
         Dim cn As SqlClient.SqlConnection
         Dim cmd As SqlClient.SqlCommand
         Dim cnFlag As Boolean = CheckConnection(cmd, parTrans, cn)
-        objGrid2DT.TableName = DB.ActPayee.DAT.DAL.ActPayeeDtl.TableName
+        objGridDT.TableName = DB.ActPayee.DAT.DAL.ActPayeeDtl.TableName
         Try
-            DB.ActPayee.DAT.DAL.ActPayeeDtl.AutoUpdateDataToDBSrv(objGrid2DT, MyAutoUpdateDBData.EnumClass.SqlDMLType.Insert, cmd, cn, parTrans)
+            DB.ActPayee.DAT.DAL.ActPayeeDtl.AutoUpdateDataToDBSrv(objGridDT, MyAutoUpdateDBData.EnumClass.SqlDMLType.Insert, cmd, cn, parTrans)
 
             ' Commit, rollback and close happen here only when cnFlag is True. Otherwise the
             ' transaction passed in is left for the caller to finish.
